@@ -1,7 +1,7 @@
 Module Main
     Sub main()
         Dim anciennecheminEphemeride As String = ""
-        anciennecheminEphemeride = anciennecheminEphemeride & FileIO.SpecialDirectories.ProgramFiles & "\Aujourd8 v2.0\Ephemeride.exe" & anciennecheminEphemeride
+        anciennecheminEphemeride = FileIO.SpecialDirectories.ProgramFiles & "\Aujourd8 v2.0\Ephemeride.exe"
         ' This relative name resolves against the current working directory.
         If FileIO.FileSystem.FileExists("Ephemeride.exe") = False Then
             MsgBox("Mise à jour impossible: Le nouveau fichier Ephemeride.exe est introuvable.", MsgBoxStyle.Critical, "Erreur")
