@@ -7,13 +7,13 @@ Module Main
             MsgBox("Mise à jour impossible: Le nouveau fichier Ephemeride.exe est introuvable.", MsgBoxStyle.Critical, "Erreur")
             Exit Sub
         ElseIf FileIO.FileSystem.FileExists(anciennecheminEphemeride) = False Then
-            MsgBox("Mise à jour impossible: Le chemin de l'ancienne version est invalide :" & Chr(13) & Chr(10) & anciennecheminEphemeride & Chr(13) & Chr(10) & "Vous devez faire une installation (ou ré-installation) complète.", MsgBoxStyle.Critical, "Erreur")
+            MsgBox("Mise à jour impossible: Le chemin de l'ancienne version est invalide :" & vbCrLf & anciennecheminEphemeride & vbCrLf & "Vous devez faire une installation (ou ré-installation) complète.", MsgBoxStyle.Critical, "Erreur")
             Exit Sub
         End If
         ' The count is checked again after every kill pass, so copies started meanwhile prompt
         ' again. Cancel leaves the old version untouched.
         While Process.GetProcessesByName("Ephemeride").Length > 0
-            If MsgBox("Ephéméride est actuellement en cours d'utilisation et va être fermé." & Chr(13) & Chr(10) & "Cliquez sur 'OK' pour fermer Ephéméride et continuer la mise à jour ou sur 'Annuler' pour arrêter la mise à jour.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel, "Avertissement") = MsgBoxResult.Cancel Then Exit Sub
+            If MsgBox("Ephéméride est actuellement en cours d'utilisation et va être fermé." & vbCrLf & "Cliquez sur 'OK' pour fermer Ephéméride et continuer la mise à jour ou sur 'Annuler' pour arrêter la mise à jour.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel, "Avertissement") = MsgBoxResult.Cancel Then Exit Sub
             Dim listeprocessus As Process() = Process.GetProcessesByName("ephemeride")
             For Each p As Process In listeprocessus
                 p.Kill()
